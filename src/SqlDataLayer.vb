@@ -4,8 +4,7 @@ Imports Npgsql
 
 Namespace Cylaza.Mediware.CAS.SqlDataLayer
 
-    ''' <summary>Runs SQL on the connection string named Pharmacy, with the values as @p0, @p1, ...
-    ''' Fill opens the connection for the query alone; Execute runs in the transaction that BeginTransaction starts.</summary>
+    ''' <summary>Runs SQL with the values as @p0, @p1, ...: Fill on its own, Execute in the transaction begun.</summary>
     Public Class DataAccess
         Implements IDisposable
 
@@ -41,7 +40,6 @@ Namespace Cylaza.Mediware.CAS.SqlDataLayer
             Transaction.Commit()
         End Sub
 
-        ''' <summary>Closes the connection; a transaction not committed is rolled back.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
             Connection.Dispose()
         End Sub
@@ -65,8 +63,7 @@ Namespace Cylaza.Mediware.CAS.SqlDataLayer
                         " join Nurstaton on Ns_Code = Prc_Code join Outlet on Ou_Code = Ns_Outlet where Prc_Type = 'NS'" & OutletCriteria & " order by 3 desc, 1")
         End Function
 
-        ''' <summary>Counts the unposted receipts and entries of Code, and the unposted entries of the nursing stations
-        ''' that Code supplies, in the month from FromDate.</summary>
+        ''' <summary>Counts the unposted receipts and entries of Code, and those of the stations it supplies, in the month.</summary>
         Public Function GetUnpostedEntries(ByVal Code As String, ByVal Type As String, ByVal FromDate As DateTime) As DataRow
             Return Fill("select count(*) filter (where Se_Code = @p0 and Se_Type = @p1 and Se_Qty > 0) as Receipts," &
                         " count(*) filter (where Se_Code = @p0 and Se_Type = @p1) as Entries," &
@@ -82,8 +79,7 @@ Namespace Cylaza.Mediware.CAS.SqlDataLayer
             Execute("delete from MonthlyStock where Ms_Code = @p0 and Ms_Type = @p1 and Ms_Month = @p2", Code, Type, Month)
         End Sub
 
-        ''' <summary>Writes the month's stock of each item: the previous month's closing, plus the posted receipts,
-        ''' less the posted issues; then moves the last processed date to the month's last day.</summary>
+        ''' <summary>Writes each item's month from the previous closing and the posted entries; moves the last processed date.</summary>
         Public Sub WriteMonthlyStock(ByVal Code As String, ByVal Type As String, ByVal Month As DateTime)
             Execute("insert into MonthlyStock select @p0, @p1, Item, @p2, sum(Opening), sum(Received), sum(Issued), sum(Opening + Received - Issued) from" &
                     " (select Ms_Item as Item, Ms_Closing as Opening, 0 as Received, 0 as Issued from MonthlyStock" &

@@ -24,7 +24,7 @@ Public Class MonthlyStockProcessTests
         Return New Date(Today.Year, Today.Month, 1).AddMonths(n).ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture)
     End Function
 
-    ''' <summary>The fields of a row, or comma-separated of several rows, with their process months as offsets from now.</summary>
+    ''' <summary>The fields of a row, or comma-separated of several, with the process months as offsets from now.</summary>
     Private Shared Function Params(ByVal sCode As String, ByVal sType As String, ByVal mhCode As String, ByVal Months As String, Optional ByVal sCount As String = "1") As Dictionary(Of String, String)
         Dim Dates As String() = Months.Split(","c).Select(Function(m) Mo(CInt(m))).ToArray()
         Return New Dictionary(Of String, String) From {{"sCode", sCode}, {"sType", sType}, {"mhCode", mhCode}, {"opendate", String.Join(",", Dates.Select(Function(d) Mo(-4)))},
@@ -35,11 +35,6 @@ Public Class MonthlyStockProcessTests
         Return Sql("select string_agg(concat_ws(' ', Ms_Item, Ms_Opening, Ms_Received, Ms_Issued, Ms_Closing), ', ' order by Ms_Item) from MonthlyStock" &
                    " where Ms_Code = 'OP1' and Ms_Month = mo(" & Month & ")")
     End Function
-
-    <Fact>
-    Public Sub ValidatesAnOutletWithAllEntriesPosted()
-        Assert.Equal("success", PharmacyStore_MonthlyStockProcess.ValidateStoreorOutlet(Params("OP1", "Outlet", "H1", "-2")))
-    End Sub
 
     <Fact>
     Public Sub ProcessWritesTheMonthAndMovesTheLastProcessedDate()
@@ -56,12 +51,13 @@ Public Class MonthlyStockProcessTests
     End Sub
 
     <Theory>
+    <InlineData("OP1", "Outlet", "H1", "-2", "success")>
     <InlineData("OP2", "Outlet", "H2", "-3", "AlertMsg1")>
     <InlineData("OP2", "Outlet", "H2", "-2", "AlertMsg2")>
     <InlineData("OP1", "Outlet", "H1", "-1", "AlertMsg3")>
     <InlineData("W1", "NS", "H1", "-1", "AlertMsg4")>
     <InlineData("W2", "NS", "H2", "0", "Error2")>
-    Public Sub ValidationFindsWhatStopsTheMonth(ByVal sCode As String, ByVal sType As String, ByVal mhCode As String, ByVal Month As String, ByVal Expected As String)
+    Public Sub ValidatesTheMonthOrFindsWhatStopsIt(ByVal sCode As String, ByVal sType As String, ByVal mhCode As String, ByVal Month As String, ByVal Expected As String)
         Assert.Equal(Expected, PharmacyStore_MonthlyStockProcess.ValidateStoreorOutlet(Params(sCode, sType, mhCode, Month)))
     End Sub
 
