@@ -204,6 +204,9 @@ Partial Class PharmacyStore_MonthlyStockProcess
             MonthlyStockProcessDetailsList = New List(Of IndentDTO)
             For i = 0 To sCodeList.Count - 1 Step 1
                 Dim objDto As New IndentDTO
+                openingdate = Nothing
+                processdate = Nothing
+                lastprocceddate = Nothing
                 If IsNothing(openingdateList(i)) = False And openingdateList(i) = "" = False Then
                     GenFunction.ConvertToDate(openingdateList(i), openingdate, "dd/MM/yyyy hh:mm:ss tt")
                 End If

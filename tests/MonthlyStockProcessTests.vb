@@ -72,6 +72,15 @@ Public Class MonthlyStockProcessTests
     End Sub
 
     <Fact>
+    Public Sub ProcessingTakesNoDateFromThePreviousRow()
+        Sql("update MonthlyProcess set Prc_LastDate = mo(-2, -1) where Prc_Code = 'W1'")
+        Dim Data As Dictionary(Of String, String) = Params("OP1,W1", "Outlet,NS", "H1,H1", "-2,-2", "2")
+        Data("processdate") = Mo(-2) & ","
+        Assert.StartsWith("Incorrect Processing Date: NS W1 ", PharmacyStore_MonthlyStockProcess.StoreorOutlet_Process(Data))
+        Assert.Equal("PARA 0 0 0 0", Stock(-2))
+    End Sub
+
+    <Fact>
     Public Sub ProcessingRowsLockedElsewhereCannotDelete()
         Using Locker As New NpgsqlConnection(ConnectionString)
             Locker.Open()
