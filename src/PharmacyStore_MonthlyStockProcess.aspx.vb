@@ -87,9 +87,9 @@ Partial Class PharmacyStore_MonthlyStockProcess
     Public Shared Function ValidateStoreorOutlet(paramData As Dictionary(Of String, String)) As String
         Dim SuccessFlag As String
         Try
-            Dim lastprocceddate As DateTime
-            Dim proccessdate As DateTime
             Dim openingdate As DateTime
+            Dim processdate As DateTime
+            Dim lastprocceddate As DateTime
             Dim GenFunction As New GenFunction
             Dim GenFunction1 As New GenFunction
             Dim sCode As String
@@ -103,32 +103,31 @@ Partial Class PharmacyStore_MonthlyStockProcess
 
             opendate = paramData("opendate")
             If Not IsNothing(paramData("opendate")) And paramData("opendate") <> "" Then
-                GenFunction.ConvertToDate(paramData("opendate"), lastprocceddate, "dd/MM/yyyy hh:mm:ss tt")
-                GenFunction.ConvertToDate(opendate, lastprocceddate, "dd/MM/yyyy hh:mm:ss tt")
+                GenFunction.ConvertToDate(opendate, openingdate, "dd/MM/yyyy hh:mm:ss tt")
             Else
                 SuccessFlag = "Error1"
                 Exit Try
             End If
 
             If Not IsNothing(paramData("processdate")) And paramData("processdate") <> "" Then
-                GenFunction1.ConvertToDate(paramData("processdate"), proccessdate, "dd/MM/yyyy hh:mm:ss tt")
+                GenFunction1.ConvertToDate(paramData("processdate"), processdate, "dd/MM/yyyy hh:mm:ss tt")
             End If
 
             If Not IsNothing(paramData("lastDate")) And paramData("lastDate") <> "" Then
-                GenFunction1.ConvertToDate(paramData("lastDate"), openingdate, "dd/MM/yyyy hh:mm:ss tt")
+                GenFunction1.ConvertToDate(paramData("lastDate"), lastprocceddate, "dd/MM/yyyy hh:mm:ss tt")
             End If
 
             sCode = paramData("sCode")
             sType = paramData("sType")
             mhCode = paramData("mhCode")
 
-            If (proccessdate.AddMonths(1) > Date.Now.Date) Then
+            If (processdate.AddMonths(1) > Date.Now.Date) Then
                 SuccessFlag = "Error2"
                 Exit Try
             End If
 
             If sType = "Outlet" Then
-                resp = New IndentBLL().ValidateStoreorOutlet(sCode, sType, lastprocceddate, mhCode, proccessdate)
+                resp = New IndentBLL().ValidateStoreorOutlet(sCode, sType, openingdate, mhCode, processdate)
                 If TypeOf resp Is String Then
                     If resp = "Success" Then
                         SuccessFlag = "success"
@@ -143,7 +142,7 @@ Partial Class PharmacyStore_MonthlyStockProcess
                     End If
                 End If
             ElseIf sType = "NS" Then
-                resp = New IndentBLL().ValidateStoreorOutlet(sCode, sType, lastprocceddate, mhCode, proccessdate)
+                resp = New IndentBLL().ValidateStoreorOutlet(sCode, sType, openingdate, mhCode, processdate)
                 If TypeOf resp Is String Then
                     If resp = "Success" Then
                         SuccessFlag = "success"
