@@ -91,14 +91,12 @@ Partial Class PharmacyStore_MonthlyStockProcess
             Dim processdate As DateTime
             Dim lastprocceddate As DateTime
             Dim GenFunction As New GenFunction
-            Dim GenFunction1 As New GenFunction
             Dim sCode As String
             Dim sType As String
             Dim mhCode As String
             Dim opendate As String
             Dim IndentBLL As New IndentBLL
-            Dim resp As New Object
-            resp = New Object
+            Dim resp As Object
 
 
             opendate = paramData("opendate")
@@ -110,11 +108,11 @@ Partial Class PharmacyStore_MonthlyStockProcess
             End If
 
             If Not IsNothing(paramData("processdate")) And paramData("processdate") <> "" Then
-                GenFunction1.ConvertToDate(paramData("processdate"), processdate, "dd/MM/yyyy hh:mm:ss tt")
+                GenFunction.ConvertToDate(paramData("processdate"), processdate, "dd/MM/yyyy hh:mm:ss tt")
             End If
 
             If Not IsNothing(paramData("lastDate")) And paramData("lastDate") <> "" Then
-                GenFunction1.ConvertToDate(paramData("lastDate"), lastprocceddate, "dd/MM/yyyy hh:mm:ss tt")
+                GenFunction.ConvertToDate(paramData("lastDate"), lastprocceddate, "dd/MM/yyyy hh:mm:ss tt")
             End If
 
             sCode = paramData("sCode")
@@ -177,7 +175,6 @@ Partial Class PharmacyStore_MonthlyStockProcess
             Dim processdate As DateTime
             Dim openingdate As DateTime
             Dim GenFunction As New GenFunction
-            Dim GenFunction1 As New GenFunction
             Dim sCodeList As String()
             Dim sTypeList As String()
             Dim mhCodeList As String()
@@ -211,7 +208,7 @@ Partial Class PharmacyStore_MonthlyStockProcess
                 End If
 
                 If IsNothing(processdateList(i)) = False And processdateList(i) = "" = False Then
-                    GenFunction1.ConvertToDate(processdateList(i), processdate, "dd/MM/yyyy hh:mm:ss tt")
+                    GenFunction.ConvertToDate(processdateList(i), processdate, "dd/MM/yyyy hh:mm:ss tt")
                 End If
 
                 If IsNothing(lastprocceddateList(i)) = False And lastprocceddateList(i) = "" = False Then
@@ -249,7 +246,7 @@ Partial Class PharmacyStore_MonthlyStockProcess
         Catch ex As Exception
             Dim objException As New GenFunction
             objException.AddToLogFile("Failed to ValidateStoreorOutlet :" & ex.Message, "", "", Nothing)
-            If ex.Message.ToString.Contains("Invalid Entry") Or ex.Message.ToString.Contains("Incorrect Processing Date") Or ex.Message.ToString.Contains("Cannot delete from table") Then
+            If ex.Message.Contains("Invalid Entry") Or ex.Message.Contains("Incorrect Processing Date") Or ex.Message.Contains("Cannot delete from table") Then
                 SuccessFlag = ex.Message
             Else
                 SuccessFlag = "Failure"
