@@ -203,15 +203,15 @@ Partial Class PharmacyStore_MonthlyStockProcess
                 openingdate = Nothing
                 processdate = Nothing
                 lastprocceddate = Nothing
-                If IsNothing(openingdateList(i)) = False And openingdateList(i) = "" = False Then
+                If IsNothing(openingdateList(i)) = False And openingdateList(i) <> "" Then
                     GenFunction.ConvertToDate(openingdateList(i), openingdate, "dd/MM/yyyy hh:mm:ss tt")
                 End If
 
-                If IsNothing(processdateList(i)) = False And processdateList(i) = "" = False Then
+                If IsNothing(processdateList(i)) = False And processdateList(i) <> "" Then
                     GenFunction.ConvertToDate(processdateList(i), processdate, "dd/MM/yyyy hh:mm:ss tt")
                 End If
 
-                If IsNothing(lastprocceddateList(i)) = False And lastprocceddateList(i) = "" = False Then
+                If IsNothing(lastprocceddateList(i)) = False And lastprocceddateList(i) <> "" Then
                     GenFunction.ConvertToDate(lastprocceddateList(i), lastprocceddate, "dd/MM/yyyy hh:mm:ss tt")
                 End If
 
