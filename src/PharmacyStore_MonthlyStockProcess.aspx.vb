@@ -10,10 +10,10 @@ Partial Class PharmacyStore_MonthlyStockProcess
     Implements System.Web.SessionState.IRequiresSessionState
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim Global_asaxObj As New Cylaza.Mediware.CAS.Domain.SettingsBLL
+        Dim SettingsBLL As New SettingsBLL
         Dim HospitalSettingsDto As HospitalSettingsDto
 
-        HospitalSettingsDto = Global_asaxObj.GetHospitalSettings
+        HospitalSettingsDto = SettingsBLL.GetHospitalSettings
 
         If IsPostBack = False Then
             Me.ViewState("CentralHospital") = HospitalSettingsDto.CentralStore
@@ -153,8 +153,8 @@ Partial Class PharmacyStore_MonthlyStockProcess
             End If
 
         Catch ex As Exception
-            Dim objException As New GenFunction
-            objException.AddToLogFile("Failed to ValidateStoreorOutlet :" & ex.Message, "", "", Nothing)
+            Dim GenFunction As New GenFunction
+            GenFunction.AddToLogFile("Failed to ValidateStoreorOutlet :" & ex.Message, "", "", Nothing)
             SuccessFlag = "Error Happens"
         End Try
 
@@ -244,8 +244,8 @@ Partial Class PharmacyStore_MonthlyStockProcess
 
 
         Catch ex As Exception
-            Dim objException As New GenFunction
-            objException.AddToLogFile("Failed to ValidateStoreorOutlet :" & ex.Message, "", "", Nothing)
+            Dim GenFunction As New GenFunction
+            GenFunction.AddToLogFile("Failed to ValidateStoreorOutlet :" & ex.Message, "", "", Nothing)
             If ex.Message.Contains("Invalid Entry") Or ex.Message.Contains("Incorrect Processing Date") Or ex.Message.Contains("Cannot delete from table") Then
                 SuccessFlag = ex.Message
             Else
